@@ -852,7 +852,6 @@ Public Class Class_ApplockerLog
 
             '-------------------------------------------------
             status_show("Log einlesen", False)
-            status_fehler_show("", True)
             error_description = ""
 
             xix = 1

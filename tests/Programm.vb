@@ -16,6 +16,11 @@ Friend Module Programm
     Friend ReadOnly Meldungen As New List(Of String)
 
     ''' <summary>
+    ''' The red line's text while the last message box was open.
+    ''' </summary>
+    Friend Fehlerzeile As String
+
+    ''' <summary>
     ''' Writes the ini from "key=value" lines (Nothing: no ini), makes an empty database from the
     ''' shipped schema and resets the state that one run leaves behind.
     ''' </summary>
@@ -85,10 +90,28 @@ Friend Module Programm
             If xform.Modal Then
                 Dim xtext = xform.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                 Meldungen.Add(xform.Text & ": " & If(xtext Is Nothing, "", xtext.GetValue(xform)))
+                Fehlerzeile = Allgemein.f.status_fehler.Text
                 xform.DialogResult = DialogResult.OK
                 Exit For
             End If
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Places the sample logs of xsamples where the program looks for the logs of computer xname,
+    ''' its share \\xname\c$, and runs xaktion; the share is removed afterwards.
+    ''' </summary>
+    Friend Sub Mit_Computer(ByVal xname As String, ByVal xsamples As String, ByVal xaktion As Action)
+        Dim xlogs As String = "/" & xname & "/c$/windows/System32/Winevt/Logs/"
+        IO.Directory.CreateDirectory(xlogs)
+        Try
+            For Each xdatei In IO.Directory.GetFiles(Samples & xsamples)
+                IO.File.Copy(xdatei, xlogs & IO.Path.GetFileName(xdatei))
+            Next
+            xaktion()
+        Finally
+            IO.Directory.Delete("/" & xname, True)
+        End Try
     End Sub
 
     ''' <summary>
