@@ -46,19 +46,24 @@ Public Class Class_h
     End Function
 
     ''' <summary>
-    ''' Opens a file or address with the system's shell. xwarten waits for the started program to
-    ''' end; xsichtbar False starts it hidden. Any failure is kept in error_description.
+    ''' Opens a file or address with the system's shell; off Windows the desktop's opener xdg-open
+    ''' takes that part. xwarten waits for the started program to end; xsichtbar False starts it
+    ''' hidden. A failure is kept in error_description and gives False.
     ''' </summary>
     Public Shared Function shell_run_short(ByVal xziel As String, ByVal xwarten As Boolean, ByVal xsichtbar As Boolean) As Boolean
         shell_run_short = False
         Try
             Dim xinfo As New ProcessStartInfo(xziel)
             xinfo.UseShellExecute = True
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                xinfo = New ProcessStartInfo("xdg-open", """" & xziel & """")
+                xinfo.UseShellExecute = False
+            End If
             If xsichtbar = False Then
                 xinfo.WindowStyle = ProcessWindowStyle.Hidden
             End If
             Dim xprocess As Process = Process.Start(xinfo)
-            If xwarten = True And Not xprocess Is Nothing Then
+            If xwarten = True Then
                 xprocess.WaitForExit()
             End If
             shell_run_short = True

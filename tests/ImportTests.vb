@@ -30,7 +30,7 @@ Public Class ImportTests
                     f.datei.Text = Samples & "pc01/" & EXE
                     f.Import_btn.PerformClick()
                     Assert.Equal("3", f.anz_lbl.Text)
-                    Assert.Equal("PC01", f.DataGridView1.Rows(0).Cells("Machinename").Value)
+                    Assert.Equal("PC01", f.DataGridView1.Rows(0).Cells("machinename").Value)
                     Assert.Equal("EXE and DLL", f.DataGridView1.Rows(0).Cells("Logname").Value)
                     f.Import_btn.PerformClick()
                 End Sub)

@@ -15,7 +15,7 @@ Public Class StartTests
                     Assert.Equal("0.08", f.Label_version.Text)
                     Assert.Equal("2", f.anz_lbl.Text)
                     Assert.Equal(2, f.DataGridView1.Rows.Count)
-                    Assert.Equal("PC02", f.DataGridView1.Rows(0).Cells("Machinename").Value)
+                    Assert.Equal("PC02", f.DataGridView1.Rows(0).Cells("machinename").Value)
                     Assert.Equal("EXE and DLL", f.DataGridView1.Rows(1).Cells("Logname").Value)
                     Assert.True(f.Timer_import_start.Enabled)
                 End Sub)
