@@ -257,6 +257,20 @@ Module Allgemein
             End With
             dt_dateien.Columns.Add(dt_column)
 
+            dt_column = New DataColumn
+            With dt_column
+                .ColumnName = "Zeilen"
+                .DataType = System.Type.GetType("System.Int32")
+            End With
+            dt_dateien.Columns.Add(dt_column)
+
+            dt_column = New DataColumn
+            With dt_column
+                .ColumnName = "error"
+                .DataType = System.Type.GetType("System.String")
+            End With
+            dt_dateien.Columns.Add(dt_column)
+
 
             dt_Mail_messages.TableName = "Messages"
             dt_column = New DataColumn

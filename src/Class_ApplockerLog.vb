@@ -779,6 +779,7 @@ Public Class Class_ApplockerLog
                     logReader = New EventLogReader(xquery_each)
                     start_import_05_log_to_DB(logReader)
                 Catch ex As Exception
+                    dt_dateien.Rows(ix)("error") = Err.Description
                     write_log(True, vlog_file, vlog_table, True, "start_import_03_log()", "Dateien prüfen", xdatei & ": " & Err.Description)
                     status_fehler_show(xdatei & ": " & Err.Description, True)
                     Mail_messages_add(True, Err.Description, "01_Prüfen")

@@ -6,7 +6,16 @@ Imports System.Data.SqlClient
 Imports System.Windows.Forms.ListView
 Public Class Class_Mail
 
+    ''' <summary>
+    ''' Sends the report of the run as HTML to the recipients of the ini, marked important when a
+    ''' message of the run is an error. Without a mail server in the ini no mail is sent.
+    ''' </summary>
     Sub mail_erstellen()
+        If vMail_server = "" Then
+            Exit Sub
+        End If
+        Dim ximportance As Boolean = dt_Mail_messages.Select("error = True").Length > 0
+        send_mail(vMail_from, vMail_To, vMail_CC, "", vMail_subject, True, mail_body(), ximportance)
     End Sub
 
     ''' <summary>
@@ -148,6 +157,9 @@ Public Class Class_Mail
                         xkomma = InStr(xto_str, ";")
                         If xkomma = 0 Then
                             xto = Mid(xto_str, xkomma + 1)
+                            If Trim(xto) <> "" Then
+                                myMailMessage.To.Add(Trim(xto))
+                            End If
                             Exit For
                         Else
                             xto = Strings.Left(xto_str, xkomma - 1)
@@ -175,6 +187,9 @@ Public Class Class_Mail
                         xkomma = InStr(xcc_str, ";")
                         If xkomma = 0 Then
                             xcc = Mid(xcc_str, xkomma + 1)
+                            If Trim(xcc) <> "" Then
+                                myMailMessage.CC.Add(Trim(xcc))
+                            End If
                             Exit For
                         Else
                             xcc = Strings.Left(xcc_str, xkomma - 1)
