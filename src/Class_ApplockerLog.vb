@@ -946,8 +946,7 @@ Public Class Class_ApplockerLog
                             End Try
 
                             xfieldname = "TargetUser"
-                            ' Property 7 is also the source of PolicyName below. A failure here is
-                            ' ignored silently and leaves TargetUser empty.
+                            ' A failure here is ignored silently and leaves TargetUser empty.
                             Try
                                 xdt_events_row(xfieldname) = xevent.Properties(7).Value.ToString()
                             Catch ex As Exception
@@ -996,14 +995,14 @@ Public Class Class_ApplockerLog
                             End Try
 
 
-                            ' Detail fields are read only for event IDs above 8001. Indexes 4, 7,
-                            ' 8 and 10 are used only when Count is at least two above the index;
+                            ' Detail fields are read only for event IDs above 8001. Indexes 1, 4, 8
+                            ' and 10 are used only when Count is at least two above the index;
                             ' indexes 12 and 14 need Count only one above.
                             If xid > 8001 Then
                                 xfieldname = "PolicyName"
                                 Try
-                                    If xevent.Properties.Count > 8 Then
-                                        xdt_events_row(xfieldname) = Left(xevent.Properties(7).Value.ToString(), 255)
+                                    If xevent.Properties.Count > 2 Then
+                                        xdt_events_row(xfieldname) = Left(xevent.Properties(1).Value.ToString(), 255)
                                     End If
                                 Catch ex As Exception
                                 End Try

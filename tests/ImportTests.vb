@@ -44,6 +44,8 @@ Public Class ImportTests
         Assert.Equal("Microsoft-Windows-AppLocker/EXE and DLL", xrow("Logname"))
         Assert.Equal("Warning", xrow("LevelDisplayname"))
         Assert.Equal("S-1-5-21-1000-2000-3000-1105", xrow("TargetUser"))
+        Assert.Equal("EXE", xrow("PolicyName"))
+        Assert.Equal("-", xrow("RuleName"))
         Assert.Equal("5120", xrow("TargetProcessId").ToString())
         Assert.Equal(" OSDRIVE \USERS\ANNA\DOWNLOADS\SETUP.EXE", xrow("FilePath"))
         Assert.Equal("A1B2C3D4E5F60718293A4B5C6D7E8F90A1B2C3D4E5F60718293A4B5C6D7E8F90", xrow("FileHash"))
