@@ -106,7 +106,7 @@ Friend Module Programm
         IO.Directory.CreateDirectory(xlogs)
         Try
             For Each xdatei In IO.Directory.GetFiles(Samples & xsamples)
-                IO.File.Copy(xdatei, xlogs & IO.Path.GetFileName(xdatei))
+                IO.File.Copy(xdatei, xlogs & IO.Path.GetFileName(xdatei), True)
             Next
             xaktion()
         Finally
