@@ -53,11 +53,11 @@ Public Class Class_h
     Public Shared Function shell_run_short(ByVal xziel As String, ByVal xwarten As Boolean, ByVal xsichtbar As Boolean) As Boolean
         shell_run_short = False
         Try
-            Dim xinfo As New ProcessStartInfo(xziel)
-            xinfo.UseShellExecute = True
+            Dim xinfo As ProcessStartInfo
             If Environment.OSVersion.Platform = PlatformID.Unix Then
-                xinfo = New ProcessStartInfo("xdg-open", """" & xziel & """")
-                xinfo.UseShellExecute = False
+                xinfo = New ProcessStartInfo("xdg-open", """" & xziel & """") With {.UseShellExecute = False}
+            Else
+                xinfo = New ProcessStartInfo(xziel) With {.UseShellExecute = True}
             End If
             If xsichtbar = False Then
                 xinfo.WindowStyle = ProcessWindowStyle.Hidden

@@ -5,7 +5,6 @@
 Public Class ExcelApplication
 
     Private ReadOnly xzellen As New Dictionary(Of Point, Object)
-    Private xvisible As Boolean
 
     Public Structure Point
         Public Zeile As Integer
@@ -51,12 +50,11 @@ Public Class ExcelApplication
         Return New ExcelRange(Me, 1, xspalte)
     End Function
 
-    Public Property Visible As Boolean
-        Get
-            Return xvisible
-        End Get
+    ''' <summary>
+    ''' Making Excel visible writes the sheet to standard output.
+    ''' </summary>
+    Public WriteOnly Property Visible As Boolean
         Set(value As Boolean)
-            xvisible = value
             If value Then
                 Ausgeben()
             End If
