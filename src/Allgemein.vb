@@ -101,14 +101,14 @@ Module Allgemein
                 ' ends with a backslash.
                 If Left(inhalt, 2) = ".\" Then
                     If class_h_directory.get_upper_dir(System.IO.Path.GetDirectoryName(vverzeichnis_programm)) <> "" Then
-                        inhalt = Replace(inhalt, ".\", vverzeichnis_programm)
+                        inhalt = Replace(inhalt, ".\", vverzeichnis_programm, 1, 1)
                     End If
                 End If
                 ' The "..\" check runs after ".\", so that "..\x" is not mistaken for a ".\"
                 ' prefix.
                 If Left(inhalt, 3) = "..\" Then
                     If class_h_directory.get_upper_dir(System.IO.Path.GetDirectoryName(vverzeichnis_programm)) <> "" Then
-                        inhalt = Replace(inhalt, "..\", class_h_directory.get_upper_dir(System.IO.Path.GetDirectoryName(vverzeichnis_programm)))
+                        inhalt = Replace(inhalt, "..\", class_h_directory.get_upper_dir(System.IO.Path.GetDirectoryName(vverzeichnis_programm)), 1, 1)
                     End If
                 End If
                 ' Any value that still starts with ".." at this point is replaced by the program
