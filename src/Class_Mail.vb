@@ -153,21 +153,21 @@ Public Class Class_Mail
                     xto = Strings.Left(xto, xkomma - 1)
                     myMailMessage.To.Add(Trim(xto))
                     xto_str = Mid(xto_str, xkomma + 1)
-                    For i = 1 To 5
+                    Do
                         xkomma = InStr(xto_str, ";")
                         If xkomma = 0 Then
                             xto = Mid(xto_str, xkomma + 1)
                             If Trim(xto) <> "" Then
                                 myMailMessage.To.Add(Trim(xto))
                             End If
-                            Exit For
+                            Exit Do
                         Else
                             xto = Strings.Left(xto_str, xkomma - 1)
                             myMailMessage.To.Add(Trim(xto))
                             xto_str = Mid(xto_str, xkomma + 1)
                         End If
 
-                    Next
+                    Loop
 
                 End If
             End If
@@ -183,21 +183,21 @@ Public Class Class_Mail
                     xcc = Strings.Left(xcc, xkomma - 1)
                     myMailMessage.CC.Add(Trim(xcc))
                     xcc_str = Mid(xcc_str, xkomma + 1)
-                    For i = 1 To 5
+                    Do
                         xkomma = InStr(xcc_str, ";")
                         If xkomma = 0 Then
                             xcc = Mid(xcc_str, xkomma + 1)
                             If Trim(xcc) <> "" Then
                                 myMailMessage.CC.Add(Trim(xcc))
                             End If
-                            Exit For
+                            Exit Do
                         Else
                             xcc = Strings.Left(xcc_str, xkomma - 1)
                             myMailMessage.CC.Add(Trim(xcc))
                             xcc_str = Mid(xcc_str, xkomma + 1)
                         End If
 
-                    Next
+                    Loop
                 End If
             End If
 

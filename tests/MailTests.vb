@@ -84,7 +84,8 @@ Public Class MailTests
     End Sub
 
     Private ReadOnly xini() As String = {"Computer=pc02", "Mail_server=localhost", "Mail_from=applockerlog@example.org",
-                                         "Mail_To=it@example.org; chef@example.org", "Mail_CC=kopie@example.org", "Mail_subject="}
+                                         "Mail_To=it@example.org; chef@example.org; a3@example.org; a4@example.org; a5@example.org; a6@example.org; a7@example.org",
+                                         "Mail_CC=kopie@example.org; kopie2@example.org", "Mail_subject="}
 
     <Fact>
     Public Sub Automatischer_Import_sendet_den_Bericht_OK_an_To_und_CC()
@@ -94,7 +95,8 @@ Public Class MailTests
         Dim xmail As Mail = Empfangen(Sub() Mit_Computer("pc02", "pc02", Sub() Starten()))
 
         Assert.Equal("applockerlog@example.org", xmail.Absender)
-        Assert.Equal({"it@example.org", "chef@example.org", "kopie@example.org"}, xmail.Empfaenger)
+        Assert.Equal({"it@example.org", "chef@example.org", "a3@example.org", "a4@example.org", "a5@example.org", "a6@example.org", "a7@example.org",
+                      "kopie@example.org", "kopie2@example.org"}, xmail.Empfaenger)
         Assert.Equal("AppLockerLog: OK", xmail.Kopf("Subject"))
         Assert.Equal("low", LCase(xmail.Kopf("Importance")))
         Assert.StartsWith("text/html", xmail.Kopf("Content-Type"))
