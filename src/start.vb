@@ -292,6 +292,7 @@ Public Class start
     Dim o As New Class_ApplockerLog()
     o.status_show("Excel Ausgabe", False)
     o.status_fehler_show("", True)
+    xtext_fehler = ""
 
     Try
       Dim i As Integer
@@ -348,6 +349,7 @@ Public Class start
         Catch ex As Exception
           xtext_fehler = "Workbooks add (" & Err.Description & ")."
           o.status_fehler_show(xtext_fehler, True)
+          objexcel.Application.Quit()
           objexcel = Nothing
           Exit Sub
         End Try
@@ -359,6 +361,7 @@ Public Class start
         Catch ex As Exception
           xtext_fehler = "Array einfügen (" & Err.Description & ")."
           o.status_fehler_show(xtext_fehler, True)
+          objexcel.Application.Quit()
           objexcel = Nothing
           Exit Sub
         End Try
@@ -381,7 +384,10 @@ Public Class start
       End If
 
       o.status_show("Excel Ausgabe", False)
-      o.status_fehler_show("", True)
+      ' The red line is cleared only when no error of this export is shown in it.
+      If xtext_fehler = "" Then
+        o.status_fehler_show("", True)
+      End If
 
     Catch ex As Exception
       o.status_fehler_show(Err.Description, True)

@@ -61,6 +61,13 @@ Public Class ExcelApplication
         End Set
     End Property
 
+    ''' <summary>
+    ''' Ends Excel; the cells kept so far are dropped.
+    ''' </summary>
+    Public Sub Quit()
+        xzellen.Clear()
+    End Sub
+
     Friend Sub Setzen(ByVal xzeile As Integer, ByVal xspalte As Integer, ByVal xwert As Object)
         xzellen(New Point With {.Zeile = xzeile, .Spalte = xspalte}) = xwert
     End Sub

@@ -94,10 +94,8 @@ Public Class GridTests
 
         Starten(Sub()
                     Abbrechen()
-                    Dim xfehler As New List(Of String)
-                    AddHandler f.status_fehler.TextChanged, Sub() xfehler.Add(f.status_fehler.Text)
                     Dim xzeilen() As String = Excel_Ausgabe(f)
-                    Assert.Contains("Keine Einträge selektiert.", xfehler)
+                    Assert.Equal("Keine Einträge selektiert.", f.status_fehler.Text)
                     Assert.Equal(1, xzeilen.Length)
                     Assert.StartsWith("ID" & vbTab, xzeilen(0))
                 End Sub)
