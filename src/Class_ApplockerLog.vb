@@ -778,6 +778,7 @@ Public Class Class_ApplockerLog
 
                     logReader = New EventLogReader(xquery_each)
                     start_import_05_log_to_DB(logReader)
+                    logReader.Dispose()
                 Catch ex As Exception
                     dt_dateien.Rows(ix)("error") = Err.Description
                     write_log(True, vlog_file, vlog_table, True, "start_import_03_log()", "Dateien prüfen", xdatei & ": " & Err.Description)
@@ -1082,7 +1083,6 @@ Public Class Class_ApplockerLog
                                             xdt_events_row(xfieldname) = xevent.Properties(14).Value.ToString()
                                         End If
                                     Catch ex As Exception
-                                        MsgBox(Err.Description)
                                         xerror = Err.Description
                                         write_log(True, vlog_file, vlog_table, True, "start_import_05_log_to_DB()", "Feld " & xfieldname, xerror)
                                         status_fehler_show(xerror, True)

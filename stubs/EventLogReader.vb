@@ -29,6 +29,7 @@ Namespace System.Diagnostics.Eventing.Reader
     ''' Reads the whole file when it is created; a missing or unreadable file throws here.
     ''' </summary>
     Public Class EventLogReader
+        Implements IDisposable
 
         Private ReadOnly xevents As New List(Of EventRecord)
         Private xnaechstes As Integer = 0
@@ -69,6 +70,12 @@ Namespace System.Diagnostics.Eventing.Reader
             xnaechstes += 1
             Return xevents(xnaechstes - 1)
         End Function
+
+        ''' <summary>
+        ''' Nothing to release: the file was read whole and closed when the reader was made.
+        ''' </summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
 
     End Class
 

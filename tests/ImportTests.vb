@@ -102,6 +102,21 @@ Public Class ImportTests
         Assert.Empty(Meldungen)
     End Sub
 
+    ''' <summary>
+    ''' pc03 holds one event 8004 whose Fqbn has no value: its error is reported without a message
+    ''' box, which would hold up the unattended run.
+    ''' </summary>
+    <Fact>
+    Public Sub Automatisch_haelt_bei_Fqbn_ohne_Wert_nicht_an()
+        Vorbereiten("Computer=pc03")
+        Allgemein.vtimer_import_start_seconds = 1
+
+        Mit_Computer("pc03", "pc03", Sub() Starten())
+
+        Assert.Empty(Meldungen)
+        Assert.Equal(" OSDRIVE \TOOLS\OHNE.EXE", Events().Rows(0)("FilePath"))
+    End Sub
+
     <Fact>
     Public Sub Datei_leer_oder_nicht_vorhanden_wird_gemeldet()
         Vorbereiten("Computer=")
