@@ -39,6 +39,7 @@ Public Class class_h_db
         Dim CAT
         CAT = CreateObject("ADOX.Catalog")
         Call CAT.create("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & xfilename)
+        db_create_AccessDB = True
     End Function
 
     Public Shared Function db_open() As Boolean
@@ -122,7 +123,14 @@ Public Class class_h_db
         Try
             add_new_db_dt = -1
             Dim dtrow As DataRow
+            ' get_next_id closes the connection, which resets the settings, so those of the caller
+            ' are set again for the insert. A failed id lookup inserts nothing.
+            Dim xeinstellungen() As Object = {xdb_typ, xdb_name, xdb_user, xdb_pwd, xdb_server}
             Dim newid As Long = get_next_id(xtabelle)
+            If newid < 0 Then
+                Exit Function
+            End If
+            db_set(xeinstellungen(0), xeinstellungen(1), xeinstellungen(2), xeinstellungen(3), xeinstellungen(4))
             Dim xstr As String = "INSERT INTO [" & xtabelle & "] (ID) VALUES (" & newid & ")"
             Dim i As Integer = db_execute(xstr, False)
             If i > 0 Then
@@ -160,6 +168,7 @@ Public Class class_h_db
         Catch ex As Exception
             Class_h.error_description = Err.Description
             Class_h_log.write_log(Allgemein.vlog_eventlog, Allgemein.vlog_file, Allgemein.vlog_table, True, "get_double()", xsql, Err.Description)
+            db_close()
         End Try
         Return xret
     End Function
@@ -181,6 +190,7 @@ Public Class class_h_db
         Catch ex As Exception
             Class_h.error_description = Err.Description
             Class_h_log.write_log(Allgemein.vlog_eventlog, Allgemein.vlog_file, Allgemein.vlog_table, True, "get_boolean()", xsql, Err.Description)
+            db_close()
         End Try
         Return xret
     End Function
@@ -202,6 +212,7 @@ Public Class class_h_db
         Catch ex As Exception
             Class_h.error_description = Err.Description
             Class_h_log.write_log(Allgemein.vlog_eventlog, Allgemein.vlog_file, Allgemein.vlog_table, True, "get_date()", xsql, Err.Description)
+            db_close()
         End Try
         Return xret
     End Function
@@ -224,6 +235,7 @@ Public Class class_h_db
         Catch ex As Exception
             Class_h.error_description = Err.Description
             Class_h_log.write_log(Allgemein.vlog_eventlog, Allgemein.vlog_file, Allgemein.vlog_table, True, "get_sring()", xsql, Err.Description)
+            db_close()
         End Try
 
         Return get_string

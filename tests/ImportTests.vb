@@ -118,6 +118,25 @@ Public Class ImportTests
     End Sub
 
     <Fact>
+    Public Sub Neue_Zeile_kommt_in_die_mit_db_set_gewaehlte_Datenbank()
+        Vorbereiten("Computer=")
+        Allgemein.v_db_typ = 1
+        Allgemein.v_db_name = Datenbank
+        Dim xandere As String = Verzeichnis & "Andere.mdb"
+        IO.File.Copy(Datenbank, xandere, True)
+        Dim xdt As New DataTable
+        xdt.Columns.Add("ID", GetType(Long))
+
+        class_h_db.db_set(1, xandere, "", "", "")
+        Assert.Equal(1L, class_h_db.add_new_db_dt("Events", xdt))
+
+        Assert.Equal(0, Events().Rows.Count)
+        class_h_db.db_set(1, xandere, "", "", "")
+        Assert.Equal(1, class_h_db.db_to_dt("select ID from Events", True, "").Rows.Count)
+        IO.File.Delete(xandere)
+    End Sub
+
+    <Fact>
     Public Sub Datei_leer_oder_nicht_vorhanden_wird_gemeldet()
         Vorbereiten("Computer=")
         Dim f As start = Allgemein.f
