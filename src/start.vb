@@ -1,7 +1,7 @@
 Public Class start
 
   'Import starten
-  Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Import_btn.Click
+  Private Sub Import_btn_Click(sender As Object, e As EventArgs) Handles Import_btn.Click
 
     Dim o As New Class_ApplockerLog()
     o.Start_Import(True)
@@ -227,7 +227,7 @@ Public Class start
 
   End Sub
 
-  'Event-Datei ändern
+  'Computer-Filter ändern
   Private Sub cbo_machinename_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cbo_machinename.SelectedIndexChanged
     ' Only selections made by the user reload the grid, so setting SelectedIndex in code, as the
     ' reset does, triggers nothing.
@@ -239,7 +239,7 @@ Public Class start
   End Sub
 
   'alle filter zurücksetzen
-  Private Sub Button1_Click_1(sender As Object, e As EventArgs) Handles Button1.Click
+  Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
     ' These changes raise no reload because the combos are not focused, so the grid is reloaded
     ' once explicitly below.
     cbo_machinename.SelectedIndex = -1
