@@ -45,9 +45,9 @@ Public Class start
       ' fade takes about 0.8 s.
       Timer_status_ausblenden.Interval = 15
 
-      Dim xred As Integer = CInt(Status.ForeColor.R)
-      Dim xgreen As Integer = CInt(Status.ForeColor.G)
-      Dim xblue As Integer = CInt(Status.ForeColor.B)
+      Dim xred As Integer = Status.ForeColor.R
+      Dim xgreen As Integer = Status.ForeColor.G
+      Dim xblue As Integer = Status.ForeColor.B
 
       xblue = xblue + 5
       xred = xred + 5
