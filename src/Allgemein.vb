@@ -73,7 +73,6 @@ Module Allgemein
 
     Function start_01() As Boolean
 
-        Dim ergebnis As Boolean = False
         Dim cl_al As New Class_ApplockerLog
 
         Dim verzeichnis_programm As String = cl_h.programm_verzeichnis()
@@ -222,8 +221,7 @@ Module Allgemein
             class_h_db.db_close()
         End If
 
-        ergebnis = True
-        Return ergebnis
+        Return True
     End Function
 
     ''' <summary>
@@ -231,7 +229,6 @@ Module Allgemein
     ''' auto-increment. This always returns True.
     ''' </summary>
     Function start_05() As Boolean
-        Dim ergebnis As Boolean = False
         Dim dt_column As New DataColumn
 
         Try
@@ -302,20 +299,14 @@ Module Allgemein
         Catch ex As Exception
 
         End Try
-        ergebnis = True
-        Return ergebnis
+        Return True
     End Function
 
     ''' <summary>
     ''' Always returns True.
     ''' </summary>
     Function start_08() As Boolean
-        Dim ergebnis As Boolean = False
-
-        Dim cl_al As New Class_ApplockerLog
-
-        ergebnis = True
-        Return ergebnis
+        Return True
     End Function
     Sub start_10()
 

@@ -75,8 +75,6 @@ Public Class Class_ApplockerLog
             Exit Sub
         End If
 
-        Dim xClass_Mail As New Class_Mail
-
         status_show("Log einlesen ...", False)
         ' start_import_03_log returns False on every path. A manual run therefore always refreshes
         ' the grid and shows "Fertig!", and an automatic run always ends through beenden.
@@ -747,12 +745,6 @@ Public Class Class_ApplockerLog
 
         Dim xquery_each As EventLogQuery
 
-        Dim xquerystring As String = "*[System/EventID=8003 OR System/EventID=8004]"
-        Dim xquery_path As String = "c:\windows\System32\Winevt\Logs\Microsoft-Windows-AppLocker%4EXE and DLL.evtx"
-
-        xquery_path = "c:\windows\System32\Winevt\Logs\Microsoft-Windows-Application-Experience%4Program-Inventory.evtx"
-
-
         Dim xdatei As String = ""
 
         If Trim(vQuery_XPath) = "" Then
@@ -848,7 +840,6 @@ Public Class Class_ApplockerLog
 
         Dim xevent As EventRecord
         Dim xid As Long
-        Dim xdt As DataTable
 
         Try
 
@@ -1058,8 +1049,7 @@ Public Class Class_ApplockerLog
                                             xdt_events_row(xfieldname) = xevent.Properties(12).Value.ToString()
                                         Else
                                             Dim xby_array() As Byte = xevent.Properties(12).Value
-                                            Dim xstring As String = Bytes_To_String(xby_array)
-                                            xdt_events_row(xfieldname) = xstring
+                                            xdt_events_row(xfieldname) = Bytes_To_String(xby_array)
                                         End If
 
                                     End If
@@ -1103,7 +1093,7 @@ Public Class Class_ApplockerLog
                             ' first dt_to_db call.
                             Dim xsql_ins As String = "INSERT INTO events (ID) VALUES (" & xnew_id & ")"
 
-                            Dim xaffected As Integer = db_execute(xsql_ins, False)
+                            db_execute(xsql_ins, False)
                             dt_to_db(dt_events, "events", "ID")
 
                             If error_description <> "" Then
@@ -1171,7 +1161,6 @@ Public Class Class_ApplockerLog
             xdate_filter = xdate_filter + Format(xdate_before, "MM") * 100
             xdate_filter = xdate_filter + Format(xdate_before, "dd")
 
-            Dim xfiledate As Date
             Dim Filenames() As String = System.IO.Directory.GetFiles(vImport_Directory)
             For Each xdatei In Filenames
                 Dim xfile As String = class_h_file.filename_get(xdatei)

@@ -38,8 +38,7 @@ Public Class Class_Mail
 
         xbody &= "</style></head><body style=""font-family:Verdana; font-size:8pt; font-weight:normal; color:black; &"">"
 
-        Dim xvora, xvora_f As String
-        Dim xmeld As String = ""
+        Dim xvora As String
 
         'Dateien
         If dt_dateien.Rows.Count > 0 Then
@@ -52,10 +51,8 @@ Public Class Class_Mail
             For i = 0 To dt_dateien.Rows.Count - 1
                 If Not IsDBNull(dt_dateien.Rows(i)("error")) Then
                     xvora = "<span class =""error"">"
-                    xvora_f = "<span class =""error_f"">"
                 Else
                     xvora = "<span class =""OK"">"
-                    xvora_f = "<span class =""OK_f"">"
                 End If
 
                 xbody &= xvora
@@ -94,10 +91,8 @@ Public Class Class_Mail
                 For i = 0 To dv_Meldung.Count - 1
                     If dv_Meldung(i)("error") = True Then
                         xvora = "<span class =""error"">"
-                        xvora_f = "<span class =""error_f"">"
                     Else
                         xvora = "<span class =""OK"">"
-                        xvora_f = "<span class =""OK_f"">"
                     End If
                     xbody &= xvora
                     xbody &= dv_Meldung(i)("message")
