@@ -849,7 +849,7 @@ Public Class Class_ApplockerLog
 
             xix = 1
             Dim xmachine As String = ""
-            Dim xmachine_new As String = ""
+            Dim xlast_machine As String = ""
             Dim xlogname_new As String = ""
             Dim xlast_timecreated As Date = #1/1/1980 00:00:00#
 
@@ -864,9 +864,9 @@ Public Class Class_ApplockerLog
 
                     ' The cutoff is fetched again only when the machine name differs from the
                     ' previous event's. A change of log name alone keeps the cutoff already read.
-                    If xmachine <> xmachine_new Then
+                    If xmachine <> xlast_machine Then
                         xlast_timecreated = get_last_entry(xmachine, xlogname_new)
-                        xmachine_new = xmachine
+                        xlast_machine = xmachine
                     End If
                     ' get_last_entry catches its own exceptions, so a failure inside db_to_dt
                     ' shows up here only through the shared error_description. A non-empty value

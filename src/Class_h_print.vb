@@ -11,10 +11,10 @@ Public Class Class_h_print
         printer_get_default = ""
         Dim xcomputer = "."
         Dim xcimv2 = GetObject("winmgmts:{impersonationLevel=impersonate}!\\" & xcomputer & "\root\cimv2")
-        Dim becoll = xcimv2.ExecQuery("Select * from Win32_Printer where default = true")
+        Dim xprinters = xcimv2.ExecQuery("Select * from Win32_Printer where default = true")
 
-        For Each beitem In becoll
-            printer_get_default = beitem.name
+        For Each xprinter In xprinters
+            printer_get_default = xprinter.name
         Next
 
 
@@ -30,9 +30,9 @@ Public Class Class_h_print
             ' Doubling backslashes and escaping quotes keeps the name a valid WQL string literal,
             ' e.g. \\srv\p1 becomes \\\\srv\\p1.
             Dim xname As String = Replace(Replace(xdruckername, "\", "\\"), "'", "\'")
-            Dim becoll = xcimv2.ExecQuery("Select * from Win32_Printer where name = '" & xname & "'")
-            For Each beitem In becoll
-                beitem.SetDefaultPrinter()
+            Dim xprinters = xcimv2.ExecQuery("Select * from Win32_Printer where name = '" & xname & "'")
+            For Each xprinter In xprinters
+                xprinter.SetDefaultPrinter()
             Next
         Catch ex As Exception
 
@@ -59,10 +59,10 @@ Public Class Class_h_print
             'Lokaler Drucker
             Dim xcomputer = "."
             Dim xcimv2 = GetObject("winmgmts:{impersonationLevel=impersonate}!\\" & xcomputer & "\root\cimv2")
-            Dim becoll = xcimv2.ExecQuery("Select * from Win32_Printer")
+            Dim xprinters = xcimv2.ExecQuery("Select * from Win32_Printer")
             ' Callers get Nothing, not an empty table, when no printers exist or the query fails.
-            If becoll.count > 0 Then
-                For Each xprinter In becoll
+            If xprinters.count > 0 Then
+                For Each xprinter In xprinters
                     Dim NewRow As DataRow = dt.NewRow
                     NewRow("drucker") = xprinter.name
                     dt.Rows.Add(NewRow)

@@ -344,13 +344,13 @@ Public Class class_h_db
             Dim i, J As Integer
             Dim xfeldname As String
             Dim xfeldwert As String
-            Dim xfehler As String = ""
+            Dim xset As String = ""
 
             For i = 0 To dt.Rows.Count - 1
 
                 xfeldname = ""
                 xfeldwert = ""
-                xfehler = ""
+                xset = ""
 
                 For J = 0 To dt.Columns.Count - 1
                     xfeldname = dt.Columns(J).ColumnName
@@ -379,14 +379,14 @@ Public Class class_h_db
                                     xfeldwert = sql_zahl(dt.Rows(i).Item(J), 2) & ","
                                 End If
                         End Select
-                        xfehler = xfehler & xfeldname & " = " & xfeldwert
+                        xset = xset & xfeldname & " = " & xfeldwert
                     End If
                 Next
 
                 ' Drops the trailing comma, so "A = 1.00,B = Null," becomes "A = 1.00,B = Null".
-                xfehler = Left(xfehler, Len(xfehler) - 1)
+                xset = Left(xset, Len(xset) - 1)
 
-                Dim xstr As String = "UPDATE " & xtabelle & " SET " & xfehler
+                Dim xstr As String = "UPDATE " & xtabelle & " SET " & xset
                 xstr = xstr & " WHERE " & xid_feld & " = " & dt.Rows(i).Item(xid_feld)
 
                 Dim ii As Integer = db_execute(xstr, False)
@@ -413,7 +413,7 @@ Public Class class_h_db
             Dim i, J As Integer
             Dim xfeldname As String
             Dim xfeldwert As String
-            Dim xfehler As String = ""
+            Dim xset As String = ""
 
             Dim dt As DataTable = dv.Table
 
@@ -421,7 +421,7 @@ Public Class class_h_db
 
                 xfeldname = ""
                 xfeldwert = ""
-                xfehler = ""
+                xset = ""
 
                 For J = 0 To dt.Columns.Count - 1
                     xfeldname = dt.Columns(J).ColumnName
@@ -448,13 +448,13 @@ Public Class class_h_db
                                     xfeldwert = sql_zahl(dv(i).Item(J), 2) & ","
                                 End If
                         End Select
-                        xfehler = xfehler & xfeldname & " = " & xfeldwert
+                        xset = xset & xfeldname & " = " & xfeldwert
                     End If
                 Next
 
-                xfehler = Left(xfehler, Len(xfehler) - 1)
+                xset = Left(xset, Len(xset) - 1)
 
-                Dim xstr As String = "UPDATE " & xtabelle & " SET " & xfehler
+                Dim xstr As String = "UPDATE " & xtabelle & " SET " & xset
                 xstr = xstr & " WHERE " & xid_feld & " = " & dv(i).Item(xid_feld)
 
                 Dim ii As Integer = db_execute(xstr, False)

@@ -56,7 +56,7 @@ Public Class class_h_directory
 
             Dim xstart As Integer = 1
             If Left(xverz, 2) = "\\" Then
-                'ein Unservername sieht so aus; \\server\share
+                'ein UNC-Name sieht so aus: \\server\share
                 xstart = 3
             End If
             If xallgemein.instr_count(xverz, "\") > xstart Then
