@@ -659,11 +659,8 @@ Public Class Class_ApplockerLog
         ' specialfolder_system32 must end with a backslash for this path to be valid.
         Dim xDirectory As String = class_h_environment.specialfolder_system32() & "winevt\Logs"
 
-        Dim xautomatisch As Boolean = True
-
         If vImport_Directory <> "" Then
             xDirectory = vImport_Directory
-            xautomatisch = False
         End If
         dt_dateien.Clear()
 

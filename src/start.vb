@@ -141,7 +141,6 @@ Public Class start
   'Datei auswählen
   Private Sub datei_btn_Click(sender As Object, e As EventArgs) Handles datei_btn.Click
 
-    Dim xdatei As String = ""
     Dim dlg As New OpenFileDialog()
     Dim o As New Class_ApplockerLog
     Dim xverzeichnis As String = ""
